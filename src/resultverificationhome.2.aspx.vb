@@ -357,8 +357,8 @@ Partial Class LR_ResultVerificationHome
                             Dim Datareson As String = ""
                             Dim Datauser As String = ""
                             If dtbloackdeat.Rows.Count > 0 Then
-                                Datareson = "data-BlockReason=" & IIf(IsDBNull(dtbloackdeat.Rows(0)("RBC_REASON")), "", dtbloackdeat.Rows(0)("RBC_REASON"))
-                                Datauser = "data-BlockUser=" & IIf(IsDBNull(dtbloackdeat.Rows(0)("BlkUsName")), "", dtbloackdeat.Rows(0)("BlkUsName"))
+                                Datareson = "data-BlockReason='" & IIf(IsDBNull(dtbloackdeat.Rows(0)("RBC_REASON")), "", dtbloackdeat.Rows(0)("RBC_REASON")) & "'"
+                                Datauser = "data-BlockUser='" & IIf(IsDBNull(dtbloackdeat.Rows(0)("BlkUsName")), "", dtbloackdeat.Rows(0)("BlkUsName")) & "'"
                             Else
                                 Datareson = "data-BlockReason=''"
                                 Datauser = "data-BlockUser=''"
