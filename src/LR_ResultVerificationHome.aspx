@@ -22,20 +22,24 @@
     <input type="button" id="BtnLoadHome" runat="server" value="Load" />
     <input type="button" id="btnshow" runat="server" value="Show" />
     <div id="DivNurseStation" runat="server"></div>
-    <asp:UpdatePanel ID="UpdHome" runat="server">
+    <asp:UpdatePanel ID="UpdHome" runat="server" ClientIDMode="AutoID">
         <ContentTemplate>
-            <div id="divNurseStationSel" runat="server"></div>
-            <input type="hidden" id="hdnNSCode" runat="server" />
-            <input type="hidden" id="hdnpdcode" runat="server" />
-            <input type="hidden" id="hdnbillno" runat="server" />
-            <input type="hidden" id="hdncntrl" runat="server" />
-            <input type="hidden" id="hdndblver" runat="server" />
-            <input type="hidden" id="hdnproresult" runat="server" />
-            <input type="button" id="BtntempLoadHome" runat="server" value="Load" style="display:none" />
-            <input type="button" id="btndummy" runat="server" value="Check All" style="display:none" />
+            <div id="divNurseStationSel" runat="server" ClientIDMode="Static"></div>
+            <input type="hidden" id="hdnNSCode" runat="server" ClientIDMode="Static" />
+            <input type="hidden" id="hdnpdcode" runat="server" ClientIDMode="Static" />
+            <input type="hidden" id="hdnbillno" runat="server" ClientIDMode="Static" />
+            <input type="hidden" id="hdncntrl" runat="server" ClientIDMode="Static" />
+            <input type="hidden" id="hdndblver" runat="server" ClientIDMode="Static" />
+            <input type="hidden" id="hdnproresult" runat="server" ClientIDMode="Static" />
         </ContentTemplate>
+        <Triggers>
+            <asp:AsyncPostBackTrigger ControlID="BtntempLoadHome" />
+            <asp:AsyncPostBackTrigger ControlID="btndummy" />
+        </Triggers>
     </asp:UpdatePanel>
-    <asp:UpdateProgress ID="divLoadMessage" runat="server" AssociatedUpdatePanelID="UpdHome">
+    <input type="button" id="BtntempLoadHome" runat="server" value="Load" style="display:none" />
+    <input type="button" id="btndummy" runat="server" value="Check All" style="display:none" />
+    <asp:UpdateProgress ID="divLoadMessage" runat="server">
         <ProgressTemplate>Loading...</ProgressTemplate>
     </asp:UpdateProgress>
     <div id="DivResultVerification" runat="server"></div>

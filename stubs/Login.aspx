@@ -1,5 +1,5 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="StubLogin" %>
 <%-- Stand-in for the larger program's sign-in: it is not the real sign-in and checks no password. --%>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="StubLogin" %>
 <!DOCTYPE html>
 <html>
 <head><title>Sign in (stand-in)</title></head>
