@@ -14,6 +14,11 @@ function PageMethodFailed(error) {
     ShowError('Error', error.get_message());
 }
 
+// Y when the check box is checked, else N, as the page methods take their flags.
+function CheckedFlag(selector) {
+    return $(selector).is(':checked') ? 'Y' : 'N';
+}
+
 // The procedure groups checked in the chooser, comma-separated.
 function CheckedProcedureGroups() {
     return $('#divNurseStationSel li').filter(function () {
@@ -28,8 +33,8 @@ function LoadDocHome() {
         BillNo: (mode == 'BW' || mode == 'SR') ? id : '',
         Pt_No: mode == 'PW' ? id : '',
         SampNo: mode == 'SW' ? id : '',
-        DblVeri: $('#chkDoubleVeri').is(':checked') ? 'Y' : 'N',
-        ProResult: $('#chkProresult').is(':checked') ? 'Y' : 'N',
+        DblVeri: CheckedFlag('#chkDoubleVeri'),
+        ProResult: CheckedFlag('#chkProresult'),
         HeadID: ''
     };
     PageMethods.DrawResult(paramData, function (html) { $('#DivResultVerification').html(html); }, PageMethodFailed);
@@ -97,7 +102,7 @@ $(document).on('click', '#ChkAll', function () {
 $(document).on('click', '.BtnCheckALL', function () {
     $('#hdnpdcode').val($(this).closest('td').attr('data-pdcode'));
     $('#hdnbillno').val($(this).attr('data-bmcslno'));
-    $('#hdndblver').val($('#chkDoubleVeri').is(':checked') ? 'Y' : 'N');
-    $('#hdnproresult').val($('#chkProresult').is(':checked') ? 'Y' : 'N');
+    $('#hdndblver').val(CheckedFlag('#chkDoubleVeri'));
+    $('#hdnproresult').val(CheckedFlag('#chkProresult'));
     $('#btndummy').click();
 });
