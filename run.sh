@@ -15,14 +15,15 @@ fi
 
 dotnet build src/App.vbproj -nologo -v q
 
-pkill -f fastcgi-mono-server4 2>/dev/null || true
+pkill -F /tmp/labresult-nginx/fastcgi.pid -f fastcgi-mono-server4 2>/dev/null || true
 if [ -f /tmp/labresult-nginx/nginx.pid ]; then nginx -p "$root/" -c conf/nginx.conf -s stop 2>/dev/null || true; sleep 1; fi
 mkdir -p /tmp/labresult-nginx
 nohup fastcgi-mono-server4 /applications=/:"$root"/ /socket=tcp:127.0.0.1:9000 > /tmp/labresult-nginx/fastcgi.log 2>&1 &
+echo $! > /tmp/labresult-nginx/fastcgi.pid
 nginx -p "$root/" -c conf/nginx.conf
 
 page=http://127.0.0.1:8080/src/LR_ResultVerificationHome.aspx?Module=LR
-for i in $(seq 60); do curl -s -o /dev/null "$page" && break; sleep 1; done
+for i in $(seq 60); do curl -sf -o /dev/null "$page" && break; sleep 1; done
 echo "Result verification page: $page (sign in first: http://127.0.0.1:8080/stubs/Login.aspx)"
 
 if [ "${1:-}" = "test" ]; then

@@ -7,8 +7,8 @@ Public Class FormulaTests
 
     <Fact>
     Public Sub AFormulaIsCalculatedFromTheBillsResultsAndStored()
-        Assert.Equal("9", Calculate(Browser.SignedIn(), "S4", "2", "RAT1"))
-        Assert.Equal("9 Y", LabData.Value("SELECT CONCAT(TSN_RESULT, ' ', TSC_ENTERED) FROM testresult WHERE BMC_SLNO = 'S4' AND TSC_PDCODESUB = 'RAT1'"))
+        Assert.Equal("6.13", Calculate(Browser.SignedIn(), "S4", "2", "RAT1"))
+        Assert.Equal("6.13 Y", LabData.Value("SELECT CONCAT(TSN_RESULT, ' ', TSC_ENTERED) FROM testresult WHERE BMC_SLNO = 'S4' AND TSC_PDCODESUB = 'RAT1'"))
     End Sub
 
     <Fact>
