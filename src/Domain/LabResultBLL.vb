@@ -240,7 +240,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             End Try
             If Double.IsNaN(value) OrElse Double.IsInfinity(value) Then Return "E"
             Dim procedure As DataTable = GetTable("SELECT PDC_RESULTROUND, PDN_RESULTROUND FROM PROCEDURES WHERE PD_CODE = @pd", "@pd", pdCode)
-            If procedure.Rows.Count > 0 AndAlso procedure.Rows(0)("PDC_RESULTROUND").ToString = "Y" Then value = Math.Round(value, CInt(procedure.Rows(0)("PDN_RESULTROUND")), MidpointRounding.AwayFromZero)
+            If procedure.Rows.Count > 0 AndAlso procedure.Rows(0)("PDC_RESULTROUND").ToString = "Y" Then value = Math.Round(CDec(value), CInt(procedure.Rows(0)("PDN_RESULTROUND")), MidpointRounding.AwayFromZero)
             Dim text As String = value.ToString(CultureInfo.InvariantCulture)
             Execute("UPDATE testresult SET TSN_RESULT = @value, TSC_RESULT = @text, TSC_ENTERED = 'Y' WHERE BMC_SLNO = @bmc AND BMC_CNT = @cnt AND TSC_PDCODESUB = @pd",
                 "@value", value, "@text", text, "@bmc", bmcSlno, "@cnt", bmcCnt, "@pd", pdCode)
