@@ -16,7 +16,7 @@ Partial Public Class LR_ResultVerificationHome
 
     Private Shared Function HighlightFilter(ByVal text As String, ByVal filter As String) As String
         Dim encodedFilter As String = HttpUtility.HtmlEncode(filter)
-        Return Regex.Replace(HttpUtility.HtmlEncode(text), encodedFilter.Replace(".", "\."), "<span style='color:red'>" & encodedFilter.Replace("$", "$$") & "</span>", RegexOptions.IgnoreCase)
+        Return Regex.Replace(HttpUtility.HtmlEncode(text), Regex.Escape(encodedFilter), "<span style='color:red'>" & encodedFilter.Replace("$", "$$") & "</span>", RegexOptions.IgnoreCase)
     End Function
 
     <WebMethod()> _
@@ -73,7 +73,9 @@ Partial Public Class LR_ResultVerificationHome
             End If
             Return sBuilderResult.ToString
         Catch ex As Exception
-            Return ""
+            Dim GenFun As New GenFunction
+            GenFun.AddToLogFile("Failed to DrawMachineGroupResult :" & ex.Message, "", "")
+            Return "Error Happens"
         End Try
     End Function
     <WebMethod()> _
@@ -108,7 +110,9 @@ Partial Public Class LR_ResultVerificationHome
             End If
             Return sBuilderResult.ToString
         Catch ex As Exception
-            Return ""
+            Dim GenFun As New GenFunction
+            GenFun.AddToLogFile("Failed to DrawMachineValues :" & ex.Message, "", "")
+            Return "Error Happens"
         End Try
     End Function
 

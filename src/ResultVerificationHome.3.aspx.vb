@@ -153,6 +153,7 @@ Partial Public Class LR_ResultVerificationHome
         Catch ex As Exception
             Dim _genFn As GenFunction = New GenFunction
             fn.AddToLogFile("Method Name : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception Name: " + ex.Message + " Exception Source : " + ex.Source, "", "")
+            Return "F"
         End Try
     End Function
 
@@ -233,6 +234,7 @@ Partial Public Class LR_ResultVerificationHome
                 End If
 
             End If
+            Return "E"
         Catch ex As Exception
             Dim _genFn As GenFunction = New GenFunction
             fn.AddToLogFile("Method Name : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception Name: " + ex.Message + " Exception Source : " + ex.Source, "", "")

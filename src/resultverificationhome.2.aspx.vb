@@ -142,10 +142,10 @@ Partial Class LR_ResultVerificationHome
                         If row("TSC_ENTERED") = "N" Then
                             Disentry = "Style = 'background-color: rgba(136, 63, 181, 0.57);'"
                         End If
-                        sbdiv.Append("<tr class='ContentClass " & RowClass & "'  " & Disentry & " data-entered='" & row("TSC_ENTERED") & "'  data-DblVeri='" & row("PDC_DOUBLEVERIFICATION") & "'  data-Bmno='" & row("bm_no") & "' data-ptno='" & row("Pt_no") & "' data-TestDate='" & TestDateTime & "'  data-BmdDate='" & CDate(row("BMD_DATE")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & "' data-pdcode='" & row("Pd_Code") & "' data-test='" & row("TSC_PDCODESUB") & "' data-type='" & row("PDC_REPTYPE") & "' data-bmccnt='" & row("BMC_CNT") & "' data-namemainproc='" & row("pdc_desc") & "' data-bmcslno='" & row("bmc_slno") & "' data-nametest='" & row("testDesc") & "'  data-remark='" & row("TESTOUTSIDEREMARKS") & "' data-smcslno='" & (If(Not IsDBNull(row("SMC_SLNO")), row("SMC_SLNO").ToString, "")) & "' data-pdcgroup='" & row("PDC_GROUP") & "' data-pdcodemain='" & (If(Not IsDBNull(row("TSC_MAIN_PDCODESUB")), row("TSC_MAIN_PDCODESUB").ToString, "")) & "' >")
+                        sbdiv.Append("<tr class='ContentClass " & RowClass & "'  " & Disentry & " data-entered='" & row("TSC_ENTERED") & "'  data-DblVeri='" & row("PDC_DOUBLEVERIFICATION") & "'  data-Bmno='" & row("bm_no") & "' data-ptno='" & row("Pt_no") & "' data-TestDate='" & TestDateTime & "'  data-BmdDate='" & CDate(row("BMD_DATE")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & "' data-pdcode='" & row("Pd_Code") & "' data-test='" & row("TSC_PDCODESUB") & "' data-type='" & row("PDC_REPTYPE") & "' data-bmccnt='" & row("BMC_CNT") & "' data-namemainproc='" & row("pdc_desc") & "' data-bmcslno='" & row("bmc_slno") & "' data-nametest='" & row("testDesc") & "'  data-remark='" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("TESTOUTSIDEREMARKS"))) & "' data-smcslno='" & (If(Not IsDBNull(row("SMC_SLNO")), row("SMC_SLNO").ToString, "")) & "' data-pdcgroup='" & row("PDC_GROUP") & "' data-pdcodemain='" & (If(Not IsDBNull(row("TSC_MAIN_PDCODESUB")), row("TSC_MAIN_PDCODESUB").ToString, "")) & "' >")
                         Dim objSPro = row("Subprocedure")
                         Dim objSPro2 = row("Subprocedure")
-                        If objSPro.Trim.Length > 0 Then
+                        If objSPro.Trim.Length > 15 Then
                             objSPro = Left(objSPro, 15).Trim() & "..."
                         End If
 
@@ -154,7 +154,7 @@ Partial Class LR_ResultVerificationHome
                         sbdiv.Append("<td title='" & objSPro2 & "'>" & objSPro & "</td>")
                         Dim objTest = row("testDesc")
                         Dim objTest2 = row("testDesc")
-                        If objTest.Trim.Length > 0 Then
+                        If objTest.Trim.Length > 15 Then
                             objTest = Left(objTest, 15).Trim() & "..."
                         End If
                         sbdiv.Append("<td class='EnableSelection'  title='" & objTest2 & "'>" & objTest & "</td>")
@@ -205,7 +205,7 @@ Partial Class LR_ResultVerificationHome
                         Dim ToNormaltocount As Double = 0
                         Dim PanicAbnormal As Double = 0
                         Dim PanicAbnormalto As Double = 0
-                        If row("PDC_RESULTROUND") = "Y" Then
+                        If IsDBNull(row("PDC_RESULTROUND")) = False AndAlso row("PDC_RESULTROUND") = "Y" Then
                             FromNormaltocount = FormatNumber(CDec(Val(IIf(IsDBNull(row("PANIC_FROM")), 0, row("PANIC_FROM")))), Val(row("PDN_RESULTROUND")), TriState.UseDefault, TriState.UseDefault, TriState.False)
                             ToNormaltocount = FormatNumber(CDec(Val(IIf(IsDBNull(row("PANIC_TO")), 0, row("PANIC_TO")))), Val(row("PDN_RESULTROUND")), TriState.UseDefault, TriState.UseDefault, TriState.False)
                             If check <> "C" Then
@@ -246,7 +246,7 @@ Partial Class LR_ResultVerificationHome
                             If dtRemarks.Rows.Count > 0 Then
                                 If IsDBNull(dtRemarks.Rows(0)("REMARKS")) = False Then
                                     Dim lblremarks = StrConv(dtRemarks.Rows(0)("REMARKS").ToString, VbStrConv.ProperCase)
-                                    sbdiv.Append("<td  title='Procedure Remarks'><img  src='../img/Procedure.png' id='btnproremarks' class='btnproremarks' style='top: 4px;float:right;'    data-nametest='" & row("testDesc") & "' data-remarks='" & lblremarks & "'  title='Procedure Remarks'></td>")
+                                    sbdiv.Append("<td  title='Procedure Remarks'><img  src='../img/Procedure.png' id='btnproremarks' class='btnproremarks' style='top: 4px;float:right;'    data-nametest='" & row("testDesc") & "' data-remarks='" & HttpUtility.HtmlAttributeEncode(lblremarks) & "'  title='Procedure Remarks'></td>")
                                 Else
                                     sbdiv.Append("<td ></td>")
                                 End If
@@ -257,7 +257,7 @@ Partial Class LR_ResultVerificationHome
                             sbdiv.Append("<td ></td>")
                         End If
                         If IsDBNull(row("TSC_ADVICE")) = False Then
-                            sbdiv.Append("<td  title='Advice'><img  src='../Radiology/img/remarksIcon.png' id='btnadvice' class='btnadvice' style='top: 4px;float:right;'    data-Bmno='" & row("bm_no") & "' data-pdcode='" & row("Pd_Code") & "' data-test='" & row("TSC_PDCODESUB") & "' data-bmcslno='" & row("bmc_slno") & "'  data-nametest='" & row("testDesc") & "' data-advice='" & row("TSC_ADVICE") & "'  title='Advice'></td>")
+                            sbdiv.Append("<td  title='Advice'><img  src='../Radiology/img/remarksIcon.png' id='btnadvice' class='btnadvice' style='top: 4px;float:right;'    data-Bmno='" & row("bm_no") & "' data-pdcode='" & row("Pd_Code") & "' data-test='" & row("TSC_PDCODESUB") & "' data-bmcslno='" & row("bmc_slno") & "'  data-nametest='" & row("testDesc") & "' data-advice='" & HttpUtility.HtmlAttributeEncode(row("TSC_ADVICE").ToString) & "'  title='Advice'></td>")
                         Else
                             sbdiv.Append("<td ></td>")
                         End If
@@ -329,7 +329,7 @@ Partial Class LR_ResultVerificationHome
 
                         End If
                         If row("PDC_NORMTYPE") = "N" Then
-                            If IsDBNull(row("TSN_RESULT")) = False AndAlso (row("TSN_FROM_NORM") <> 0 Or row("TSN_TO_NORM") <> 0) Then
+                            If IsDBNull(row("TSN_RESULT")) = False AndAlso (IIf(IsDBNull(row("TSN_FROM_NORM")), 0, row("TSN_FROM_NORM")) <> 0 Or IIf(IsDBNull(row("TSN_TO_NORM")), 0, row("TSN_TO_NORM")) <> 0) Then
                                 If Not IsDBNull(row("TSN_FROM_NORM")) AndAlso row("TSN_RESULT") < row("TSN_FROM_NORM") Then
                                     sbdiv.Append("<div id='DivAbnormal' title='Result Is Abnormal' class=' Abnormal Legend LGShadow' style='float: right;/*position: relative;*/padding:2px;margin-right: -1px;' >A</div>")
                                 End If
@@ -357,7 +357,7 @@ Partial Class LR_ResultVerificationHome
                             Dim Datareson As String = ""
                             Dim Datauser As String = ""
                             If dtbloackdeat.Rows.Count > 0 Then
-                                Datareson = "data-BlockReason='" & IIf(IsDBNull(dtbloackdeat.Rows(0)("RBC_REASON")), "", dtbloackdeat.Rows(0)("RBC_REASON")) & "'"
+                                Datareson = "data-BlockReason='" & HttpUtility.HtmlAttributeEncode(IIf(IsDBNull(dtbloackdeat.Rows(0)("RBC_REASON")), "", dtbloackdeat.Rows(0)("RBC_REASON"))) & "'"
                                 Datauser = "data-BlockUser='" & IIf(IsDBNull(dtbloackdeat.Rows(0)("BlkUsName")), "", dtbloackdeat.Rows(0)("BlkUsName")) & "'"
                             Else
                                 Datareson = "data-BlockReason=''"

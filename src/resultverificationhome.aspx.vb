@@ -118,7 +118,7 @@ Partial Class LR_ResultVerificationHome
         Try
             Dim _dtCancel As New DataTable
             _dtCancel = objResBll.GetLabCancelReasonMaster()
-            If Not IsNothing(_dtCancel) And _dtCancel.Rows.Count > 0 Then
+            If Not IsNothing(_dtCancel) AndAlso _dtCancel.Rows.Count > 0 Then
                 ddlCancelreason.DataSource = _dtCancel
                 ddlCancelreason.DataValueField = "RS_CODE"
                 ddlCancelreason.DataTextField = "RSC_DESC"
@@ -164,7 +164,7 @@ Partial Class LR_ResultVerificationHome
             strSel = "<ul><span style=""line-height: 10px;margin-top: -10px;"" class='DocSelTitle'><input type='checkbox' id='ChkAll' runat='server' style='float: left;margin-right: 19px;'/>Change Procedure Groups</span> <img id='imgNurseClose' src='../Img/whiteclose.png' title='Close' class='BoxClose' style='background: rgb(100, 93, 93);width: 14px;height: 14px;margin-right: 6px;margin-top:19px;'>"
             For Each NurseStation As DataRow In dtProcedure.Select("", "PGC_DESC")
                 If hdnNSCode.Value <> "" Then
-                    If hdnNSCode.Value.Contains(CStr(NurseStation("PG_CODE").ToString)) Then
+                    If hdnNSCode.Value.Split(","c).Contains(CStr(NurseStation("PG_CODE").ToString)) Then
                         ClickLi = " class='Active' "
                         chk = " checked='checked' "
                         GetCode &= NurseStation("PG_CODE") & ","

@@ -10,6 +10,7 @@ Public Class LookupTests
         Dim list As String = Lookup(Browser.SignedIn(), "DOCTOR", "who")
         Assert.Contains("<li><a href=""javascript:InsertDoctor('Dr Who','D1');"">Dr <span style='color:red'>who</span></a></li>", list)
         Assert.DoesNotContain("Dr Strange", list)
+        Assert.Contains(">Dr Strange <span style='color:red'>(</span>ENT)</a>", Lookup(Browser.SignedIn(), "DOCTOR", "("))
     End Sub
 
     <Fact>

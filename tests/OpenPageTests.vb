@@ -47,5 +47,8 @@ Public Class OpenPageTests
         Assert.Contains("setcmbsel();", html)
         ' The session keeps the choice: the next opening draws the chooser with it.
         Assert.Contains("<li data-Nscode=PG2><a href='#' ><input type='checkbox'  id=", browser.OpenHtml())
+        ' A chosen code that holds another's leaves that other one unchecked.
+        html = browser.PostBack(browser.OpenHtml(), "BtntempLoadHome", New Dictionary(Of String, String) From {{"hdnNSCode", "PG10"}})
+        Assert.Contains("<li data-Nscode=PG1><a href='#' ><input type='checkbox'  id=", html)
     End Sub
 End Class

@@ -28,6 +28,7 @@ Public Class PrintTests
         Assert.Equal("T", browser.Send("ResultPrint", "BmcSlno=S7", "pdCode=HB01,WBC1,GLU1"))
         Assert.Equal("N", browser.Send("ResultPrint", "BmcSlno=S7", "pdCode=WBC1"))
         Assert.Equal("T", browser.Send("ResultPrint", "BmcSlno=S7", "pdCode=GLU1"))
+        Assert.Equal("T", browser.Send("ResultPrint", "BmcSlno=S7", "pdCode=GLU1,X'1"))
         Assert.Equal("N", Browser.SignedIn("U2").Send("ResultPrint", "BmcSlno=S7", "pdCode=GLU1"))
     End Sub
 

@@ -8,7 +8,9 @@ Public Class ResultGridTests
         Assert.Contains("data-pdCode='HB01,WBC1,GLU1,CUL1'", grid)
         Assert.Contains("<td>10.5</td>", grid)
         Assert.Contains("<td>No growth</td>", grid)
-        Assert.Contains("data-remarks='Repeat If Abnormal'", grid)
+        Assert.Contains("data-remarks='Repeat If Patient&#39;s Result Abnormal'", grid)
+        Assert.Contains("data-advice='Fast from 8 o&#39;clock'", grid)
+        Assert.Contains("data-remark='Smith&#39;s lab'", grid)
         Assert.Contains("PartialRefund.png", grid)
         Assert.Contains("<option value='Y'>Checked Ok</option>", grid)
     End Sub
@@ -31,7 +33,7 @@ Public Class ResultGridTests
         Assert.Contains("class='DblVeri Legend LGShadow'>D</div>", grid)
         Assert.Contains("<option selected value='F'>Preliminary Check</option>", grid)
         Assert.Contains("MechineResult", grid)
-        Assert.Contains("data-BlockReason='Awaiting payment' data-BlockUser='Anna Smith'", grid)
+        Assert.Contains("data-BlockReason='Awaiting patient&#39;s payment' data-BlockUser='Anna Smith'", grid)
     End Sub
 
     <Fact>
@@ -67,6 +69,7 @@ Public Class ResultGridTests
         Dim group As String = browser.Send("DrawCheckAllTbl", "pdCode=HB01,WBC1,GLU1,CUL1", "BmcSlno=S1", "DblVeri=N", "ProResult=N", "mainpdCode=CBC1")
         Assert.Contains("White Cell Count", group)
         Assert.DoesNotContain("Urine Culture", group)
+        Assert.Contains("Haemoglobin", browser.Send("DrawCheckAllTbl", "pdCode=HB01,X'1", "BmcSlno=S1", "DblVeri=N", "ProResult=N", "mainpdCode="))
     End Sub
 
     <Fact>

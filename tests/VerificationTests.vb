@@ -40,7 +40,7 @@ Public Class VerificationTests
 
     <Fact>
     Public Sub ABillDateInAnotherFormatChangesNothing()
-        Assert.Null(Verify(Browser.SignedIn(), "S2", "GLU1", "GLU1", "SM5", "Y", bmDate:="2026-12-01 10:00"))
+        Assert.Equal("F", Verify(Browser.SignedIn(), "S2", "GLU1", "GLU1", "SM5", "Y", bmDate:="2026-12-01 10:00"))
         Assert.Equal("N", Status("S2", "GLU1"))
     End Sub
 
@@ -53,6 +53,7 @@ Public Class VerificationTests
         Assert.Equal("Y", Status("S11", "WBC1"))
         Assert.Equal("N", Status("S11", "GLU1"))
         Assert.Equal("No Result Found To Update !", all())
+        Assert.Equal("No Result Found To Update !", browser.Send("UpdateAllTestResultSatus", "BmcSlno=S11", "type=Y", "DblVeri=N", "ProvResult=N", "PgCode=", "pdCode=HB01,X'1"))
     End Sub
 
     <Fact>

@@ -14,6 +14,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return " AND testresult.TSC_CHECKED IN ('N', 'F', 'P')"
         End Function
 
+        ''' <summary>The page's quoted list of codes, 'A','B', as one value for FIND_IN_SET: A,B.</summary>
+        Private Shared Function CodeSet(ByVal quotedCodes As String) As String
+            Return quotedCodes.Substring(1, quotedCodes.Length - 2).Replace("','", ",")
+        End Function
+
         Public Function GetLabBackdaysParameter(ByVal hoCode As String) As Integer
             Dim value As Object = GetValue("SELECT LPN_BACKDAYS FROM LABPARAMETER WHERE HO_CODE = @ho ORDER BY LB_CODE LIMIT 1", "@ho", hoCode)
             If value Is Nothing OrElse IsDBNull(value) Then Return 0
@@ -70,8 +75,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' <summary>The listed tests of a bill for the check-all list; pdCodes arrives from the page as A','B.</summary>
         Public Function GetResultVerificationCheck(ByVal pdCodes As String, ByVal lbCode As String, ByVal bmcSlno As String, ByVal dblVeri As Boolean, ByVal provisional As Boolean) As DataTable
             Return GetTable("SELECT testresult.PD_CODE, m.PDC_DESC, testresult.TSC_ENTERED, s.PDC_DESC AS testDesc, testresult.TSC_PDCODESUB" & ResultFrom &
-                " WHERE testresult.BMC_SLNO = @bmc AND testresult.LB_CODE = @lb AND testresult.TSC_PDCODESUB IN ('" & pdCodes & "')" &
-                StatusFilter(dblVeri, provisional) & " ORDER BY testresult.TGN_NO", "@bmc", bmcSlno, "@lb", lbCode)
+                " WHERE testresult.BMC_SLNO = @bmc AND testresult.LB_CODE = @lb AND FIND_IN_SET(testresult.TSC_PDCODESUB, @pd) > 0" &
+                StatusFilter(dblVeri, provisional) & " ORDER BY testresult.TGN_NO", "@bmc", bmcSlno, "@lb", lbCode, "@pd", pdCodes.Replace("','", ","))
         End Function
 
         Public Function GetProcedureremarks(ByVal bmcSlno As String, ByVal ptNo As String, ByVal pdCode As String) As DataTable
@@ -168,7 +173,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>Every listed test of the bill; quotedPdCodes arrives from the page as 'A','B'.</summary>
         Public Function UpdateALLResultChecking(ByVal bmcSlno As String, ByVal type As String, ByVal dblVeri As String, ByVal provResult As String, ByVal pgCode As String, ByVal quotedPdCodes As String) As String
-            Return UpdateStatus(bmcSlno, type, dblVeri, provResult, pgCode, " AND testresult.TSC_PDCODESUB IN (" & quotedPdCodes & ")", "")
+            Return UpdateStatus(bmcSlno, type, dblVeri, provResult, pgCode, " AND FIND_IN_SET(testresult.TSC_PDCODESUB, @pd) > 0", CodeSet(quotedPdCodes))
         End Function
 
         ''' <summary>Every test of the bill under the group procedure pdCode.</summary>
@@ -252,7 +257,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>The bill's verified results among the listed tests; quotedPdCodes arrives from the page as 'A','B'.</summary>
         Public Function GetSelectedResultFromVerification(ByVal bmcSlno As String, ByVal quotedPdCodes As String) As DataTable
-            Return GetTable(SelectedResult & " AND testresult.TSC_PDCODESUB IN (" & quotedPdCodes & ") ORDER BY testresult.TGN_NO", "@bmc", bmcSlno)
+            Return GetTable(SelectedResult & " AND FIND_IN_SET(testresult.TSC_PDCODESUB, @pd) > 0 ORDER BY testresult.TGN_NO", "@bmc", bmcSlno, "@pd", CodeSet(quotedPdCodes))
         End Function
 
         ''' <summary>The bill's verified results.</summary>
