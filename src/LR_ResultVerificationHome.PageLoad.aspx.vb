@@ -35,8 +35,8 @@ Partial Class LR_ResultVerificationHome
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         _genFn.CheckSession()
-        Dim divCDSal As HtmlControls.HtmlGenericControl = DirectCast(Master.FindControl("DivSampleColSelection"), HtmlControls.HtmlGenericControl)
-        divCDSal.Visible = False
+        Dim divSampleColSelection As HtmlControls.HtmlGenericControl = DirectCast(Master.FindControl("DivSampleColSelection"), HtmlControls.HtmlGenericControl)
+        divSampleColSelection.Visible = False
         LoadParam = System.Configuration.ConfigurationManager.AppSettings("LabResultLoadHomeFormat")
         If IsNothing(LoadParam) = True Then
             LoadParam = 0
@@ -45,8 +45,8 @@ Partial Class LR_ResultVerificationHome
             Dim objResBll As New LabResultBLL
             Dim objPara As New LABParameterSettingDTO
             Dim dblveri As Integer
-            Dim LearTodt As Integer = objResBll.GetLabBackdaysParameter(Session("HoCode"))
-            txtFdate.Value = DateTime.Now.AddDays(-(LearTodt)).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+            Dim labBackDays As Integer = objResBll.GetLabBackdaysParameter(Session("HoCode"))
+            txtFdate.Value = DateTime.Now.AddDays(-(labBackDays)).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
             txtTdate.Value = DateTime.Now.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
             LoadClinic()
             _genFn.CheckSession()
@@ -57,7 +57,6 @@ Partial Class LR_ResultVerificationHome
 
             lblDblVeri.InnerText = objPara.DblVerfiTestCaption.Trim
             LoadRights()
-            dblveri = 0
             dblveri = CType(ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='DOUBLE_VERI_TESTAPPROVAL'").Count
             If dblveri > 0 Then
                 lblDblVeri.Visible = True
@@ -68,11 +67,8 @@ Partial Class LR_ResultVerificationHome
                 chkDoubleVeri.Visible = False
 
             End If
-            ''End Of Double Vereification Test approval Script
-            Dim objmpara As New LABParameterSettingDTO
-            objmpara = objResBll.GetLabParameter(Session("HoCode"), Session("LbCode"))
-            hdnSMSParam.Value = objmpara.SendSMSResultReady
-            hdnCancelReasonParam.Value = objmpara.ShowCancelReason
+            hdnSMSParam.Value = objPara.SendSMSResultReady
+            hdnCancelReasonParam.Value = objPara.ShowCancelReason
             If hdnCancelReasonParam.Value = "Y" Then
                 FillCancelReason()
             End If
@@ -90,8 +86,7 @@ Partial Class LR_ResultVerificationHome
             Dim objmpara As LABParameterSettingDTO
             Dim lbcode As String = ""
             If IsNothing(Session("LbCode")) = True Then
-                Dim objResBll1 As New LabResultBLL
-                lbcode = objResBll1.GetLabOutLet(Session("HoCode").ToString().Trim()).Trim()
+                lbcode = objResBll.GetLabOutLet(Session("HoCode").ToString().Trim()).Trim()
             Else
                 lbcode = Session("LbCode").ToString()
             End If
@@ -108,7 +103,6 @@ Partial Class LR_ResultVerificationHome
                 cmbWiseSelection.Items.Add(licmb1)
             End If
         Catch ex As Exception
-            Dim _genFn As New GenFunction
             _genFn.AddToLogFile("Method Name : " & Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception Name: " & ex.Message & " Exception Path : " & Request.RawUrl + " Exception Source : " + ex.Source, "", "")
         End Try
 
@@ -136,8 +130,6 @@ Partial Class LR_ResultVerificationHome
     Private Sub LoadRights()
         Dim bL As New MenuBLL
         Dim dt_rights As New DataTable
-        Dim s As New StringBuilder
-        Dim MenuParent As String = ""
         dt_rights = bL.GetUserMenuData(Session("HoCode"), Session("UserCode"), Session("UserName"), "LR", "S", "")
         ViewState("Rights") = dt_rights
     End Sub
@@ -147,27 +139,21 @@ Partial Class LR_ResultVerificationHome
         Dim GetCode As String
         GetCode = ""
         Dim chk As String = ""
-        chk = ""
         Dim strSel As String = ""
-        strSel = ""
         Dim ClickLi As String = ""
-        ClickLi = ""
-        dtProcedure.Clear()
-        i = 0
-        GetCode = ""
-        Dim objBBook As New LabResultBLL
-        dtProcedure = objBBook.GetProcedureGroups(Request("Module"), Session("UserCode"))
+        Dim objResBll As New LabResultBLL
+        dtProcedure = objResBll.GetProcedureGroups(Request("Module"), Session("UserCode"))
         If Not IsNothing(Session("PgCode")) Then
             hdnNSCode.Value = Session("PgCode")
         End If
         If dtProcedure.Rows.Count > 0 Then
             strSel = "<ul><span style=""line-height: 10px;margin-top: -10px;"" class='DocSelTitle'><input type='checkbox' id='ChkAll' runat='server' style='float: left;margin-right: 19px;'/>Change Procedure Groups</span> <img id='imgNurseClose' src='../Img/whiteclose.png' title='Close' class='BoxClose' style='background: rgb(100, 93, 93);width: 14px;height: 14px;margin-right: 6px;margin-top:19px;'>"
-            For Each NurseStation As DataRow In dtProcedure.Select("", "PGC_DESC")
+            For Each procedureGroup As DataRow In dtProcedure.Select("", "PGC_DESC")
                 If hdnNSCode.Value <> "" Then
-                    If hdnNSCode.Value.Split(","c).Contains(CStr(NurseStation("PG_CODE").ToString)) Then
+                    If hdnNSCode.Value.Split(","c).Contains(CStr(procedureGroup("PG_CODE").ToString)) Then
                         ClickLi = " class='Active' "
                         chk = " checked='checked' "
-                        GetCode &= NurseStation("PG_CODE") & ","
+                        GetCode &= procedureGroup("PG_CODE") & ","
                     Else
                         ClickLi = ""
                         chk = ""
@@ -175,10 +161,10 @@ Partial Class LR_ResultVerificationHome
                 Else
                     ClickLi = " class='Active' "
                     chk = " checked='checked' "
-                    GetCode &= NurseStation("PG_CODE") & ","
+                    GetCode &= procedureGroup("PG_CODE") & ","
                 End If
                 i = i + 1
-                strSel &= "<li data-Nscode=" & NurseStation("PG_CODE") & "><a href='#' " & ClickLi & "><input type='checkbox' " & chk & " id=chkProcedure" & i.ToString & " style='float: left;margin-right: 19px;top: 3px;'/>" & Trim(StrConv(Trim(CStr(NurseStation("PGC_DESC"))), VbStrConv.ProperCase)) & "</a></li>"
+                strSel &= "<li data-Nscode=" & procedureGroup("PG_CODE") & "><a href='#' " & ClickLi & "><input type='checkbox' " & chk & " id=chkProcedure" & i.ToString & " style='float: left;margin-right: 19px;top: 3px;'/>" & Trim(StrConv(Trim(CStr(procedureGroup("PGC_DESC"))), VbStrConv.ProperCase)) & "</a></li>"
             Next
             strSel &= "</ul>"
             strSel &= "<input type='button' class='NewButton' id='btnNurseOk' value='Ok' runat='server' style='width: 55px;margin-left: 147px;margin-top: 5px;margin-bottom: 5px;'/>"
@@ -215,9 +201,7 @@ Partial Class LR_ResultVerificationHome
     End Sub
     Protected Sub btndummy_ServerClick(sender As Object, e As EventArgs) Handles btndummy.ServerClick
         Dim dtproc As DataTable
-        Dim objgen As GenFunction
         Dim objres As New LabResultBLL
-        dtproc = New DataTable
 
         If hdndblver.Value = "Y" Then
             dtproc = objres.GetResultVerificationCheck(hdnpdcode.Value.Trim().Replace(",", "','"), System.Web.HttpContext.Current.Session("lbCode"), hdnbillno.Value.Trim(), True, False)
@@ -237,8 +221,7 @@ Partial Class LR_ResultVerificationHome
                 i = i + 1
             Next
         End If
-        objgen = New GenFunction
-        objgen.RunScript(Me, "showcheckalltbl();", True)
+        _genFn.RunScript(Me, "showcheckalltbl();", True)
     End Sub
 
 End Class
