@@ -26,11 +26,9 @@ Partial Public Class LR_ResultVerificationHome
         Dim sBuilderResult As System.Text.StringBuilder
         Dim sBuilderColumn As System.Text.StringBuilder
         Dim dtColumnNames As DataTable
-        Dim RelTestCodes As IEnumerable(Of String)
         Dim Count As Integer
         Dim RowNo As Integer
         Dim dv As DataView
-        Dim TotalTestCount As Integer
 
         Try
             LabResultBLL = New LabResultBLL
@@ -41,11 +39,6 @@ Partial Public Class LR_ResultVerificationHome
             If IsNothing(dtMachineInterfaceData) = False AndAlso dtMachineInterfaceData.Rows.Count > 0 Then
                 dv = New DataView(dtMachineInterfaceData)
                 dtColumnNames = dv.ToTable(True, "mapcode", "pdc_desc")
-                RelTestCodes = From c In dtColumnNames
-                               Group By testcode = c(0).ToString Into Group
-                               Where Group.Count() > 0
-                               Select testcode
-                TotalTestCount = RelTestCodes.Count
                 sBuilderResult.Append("<table id='tblGroupResult' style='width:100%;' class='RulledTable'>")
                 sBuilderResult.Append("<tr>")
                 sBuilderResult.Append("<th>Date & Time</th><th>Value</th><th>Select " & sBuilderColumn.ToString & " </th>")
@@ -211,14 +204,12 @@ Partial Public Class LR_ResultVerificationHome
 
     <WebMethod()> _
     Public Shared Function LoadAjax(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim IPDBLL As New Cylaza.Mediware.CAS.Domain.LabResultBLL
+        Dim LabResultBLL As New Cylaza.Mediware.CAS.Domain.LabResultBLL
         Dim InsCoBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
         Dim dtList As New DataTable
         Dim sBuilderHTML As New System.Text.StringBuilder
-        Dim AdvDT As New DataTable
         Dim SQLWhere As String
 
-        sBuilderHTML.Append("")
         SQLWhere = ""
 
         Try
@@ -234,7 +225,7 @@ Partial Public Class LR_ResultVerificationHome
                     If paramData("sFilter").Trim.Length > 0 Then
                         SQLWhere = " upper( DOCTOR.DOC_NAME)  like '%" & paramData("sFilter").Trim.ToUpper().Replace("'", "''") & "%'"
                     End If
-                    dtList = IPDBLL.GetDocotrMulti(SQLWhere, HttpContext.Current.Session("HoCode"))
+                    dtList = LabResultBLL.GetDocotrMulti(SQLWhere, HttpContext.Current.Session("HoCode"))
                     If dtList.Rows.Count > 0 Then
                         sBuilderHTML.AppendLine("<Ul>")
                     End If
@@ -253,7 +244,7 @@ Partial Public Class LR_ResultVerificationHome
                     If paramData("sFilter").Trim.Length > 0 Then
                         SQLWhere = " upper(VW_PRODESCRIPTION.PDC_DESC) like '%" & paramData("sFilter").Trim.ToUpper.Replace("'", "''") & "%'"
                     End If
-                    dtList = IPDBLL.GetLabTest(SQLWhere, HttpContext.Current.Session("HoCode"))
+                    dtList = LabResultBLL.GetLabTest(SQLWhere, HttpContext.Current.Session("HoCode"))
                     If dtList.Rows.Count > 0 Then
                         sBuilderHTML.AppendLine("<Ul>")
                     End If
@@ -292,7 +283,7 @@ Partial Public Class LR_ResultVerificationHome
                     If paramData("sFilter").Trim.Length > 0 Then
                         SQLWhere = " upper(CUSTOMER.CUC_NAME) like '%" & paramData("sFilter").Trim.ToUpper.Replace("'", "''") & "%'"
                     End If
-                    dtList = IPDBLL.GetCustomerMulti(SQLWhere, HttpContext.Current.Session("HoCode"))
+                    dtList = LabResultBLL.GetCustomerMulti(SQLWhere, HttpContext.Current.Session("HoCode"))
                     If dtList.Rows.Count > 0 Then
                         sBuilderHTML.AppendLine("<Ul>")
                     End If
@@ -310,12 +301,10 @@ Partial Public Class LR_ResultVerificationHome
 
 
                 Case "TECHNICIAN"
-                    Dim PatBll As New LabResultBLL
-                    Dim dt As New DataTable
-                    dt = PatBll.GetLabTechnician(paramData("sFilter").Trim, "")
-                    If dt.Rows.Count > 0 Then
+                    dtList = LabResultBLL.GetLabTechnician(paramData("sFilter").Trim, "")
+                    If dtList.Rows.Count > 0 Then
                         sBuilderHTML.AppendLine("<Ul>")
-                        For Each row As DataRow In dt.Rows
+                        For Each row As DataRow In dtList.Rows
                             sBuilderHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTechnicians('" & ScriptArgument(row("LTC_DESC")) & "','" & ScriptArgument(row("LT_CODE")) & "','" & ScriptArgument(paramData("ctrl")) & "');"">" & _
                                               HighlightFilter(row("LTC_DESC").ToString, paramData("sFilter").Trim) & "</a></li>")
                         Next
@@ -339,14 +328,7 @@ Partial Public Class LR_ResultVerificationHome
     <WebMethod()> _
     Public Shared Function SavePrintBlock(ByVal paramData As Dictionary(Of String, String)) As String
         Dim LabResultBLL As New Cylaza.Mediware.CAS.Domain.LabResultBLL
-        Dim dtMasTest As New DataTable
-        Dim sBuilderHTML As New System.Text.StringBuilder
         Dim GenFun As New GenFunction
-        Dim ReturnRes As String
-
-
-        sBuilderHTML.Append("")
-        ReturnRes = ""
 
 
         Try
@@ -360,8 +342,7 @@ Partial Public Class LR_ResultVerificationHome
                 Return "F"
             End If
         Catch ex As Exception
-            Dim ErrGenFun As New GenFunction
-            ErrGenFun.AddToLogFile("Failed to SavePrintBlock :" & ex.Message, "", "")
+            GenFun.AddToLogFile("Failed to SavePrintBlock :" & ex.Message, "", "")
 
 
             Return "F"
