@@ -20,40 +20,35 @@ Partial Class LR_ResultVerificationHome
         Dim dt As New DataTable()
         Dim sbdiv As New StringBuilder()
         Dim clsFunction As New GenFunction()
-        sbdiv.Append("")
-        Dim tblId As String = ""
         Try
 
             Dim objMenuBLL As New MenuBLL
             Dim dtMenus As New DataTable
-            Dim Sbjquery As New StringBuilder
-            Dim screencontrol As String = ""
             If IsNothing(System.Web.HttpContext.Current.Session("HoCode")) Then
                 sbdiv.Append("<div>Session Expires</div>")
                 Return sbdiv.ToString
             End If
             dtMenus = objMenuBLL.GetUserMenuData(System.Web.HttpContext.Current.Session("HoCode"), System.Web.HttpContext.Current.Session("UserCode"), System.Web.HttpContext.Current.Session("UserName"), "LR", "S", "")
-            Dim EditresultEnable As Integer = 0
+            Dim rightCount As Integer = 0
             Dim stredit As String = "display: none;"
             Dim strblocorunblock As String = "display: none;"
             Dim strcancel As String = ""
             Dim Samplecancel As String = ""
             Dim PrelimCol As Char = "N"c
             Dim EnabAllTech As String = ""
-            EditresultEnable = 0 : EditresultEnable = dtMenus.Select("CMENU_UNIQUEID='EDITRESULT_INRESULTCHECK'").Count
-            If EditresultEnable > 0 Then stredit = "" Else stredit = "display: none;"
+            rightCount = dtMenus.Select("CMENU_UNIQUEID='EDITRESULT_INRESULTCHECK'").Count
+            If rightCount > 0 Then stredit = "" Else stredit = "display: none;"
 
-            EditresultEnable = 0 : EditresultEnable = dtMenus.Select("CMENU_UNIQUEID='PROVI_RESULTMARK_INENTRY'").Count
-            If EditresultEnable > 0 Then PrelimCol = "P" Else PrelimCol = "N"
-            EditresultEnable = 0 : EditresultEnable = dtMenus.Select("CMENU_UNIQUEID='RESULTPRNT_BLOCKORUNBLOCK'").Count
-            If EditresultEnable > 0 Then strblocorunblock = "" Else strblocorunblock = "display: none;"
-            EditresultEnable = 0 : EditresultEnable = dtMenus.Select("CMENU_UNIQUEID='RESULT_ENTRY_CANCELLATION'").Count
-            If EditresultEnable > 0 Then strcancel = "Y" Else strcancel = "N"
-            EditresultEnable = 0 : EditresultEnable = dtMenus.Select("CMENU_UNIQUEID='SAMPLE_CANCELLATION'").Count
-            If EditresultEnable > 0 Then Samplecancel = "Y" Else Samplecancel = "N"
-            EditresultEnable = 0 : EditresultEnable = dtMenus.Select("CMENU_UNIQUEID='ALOW_LABTECHN_EDIT_VERIFICATION'").Count
-            If EditresultEnable > 0 Then EnabAllTech = "Y" Else EnabAllTech = "N"
-            Dim dtBill As New DataTable
+            rightCount = dtMenus.Select("CMENU_UNIQUEID='PROVI_RESULTMARK_INENTRY'").Count
+            If rightCount > 0 Then PrelimCol = "P" Else PrelimCol = "N"
+            rightCount = dtMenus.Select("CMENU_UNIQUEID='RESULTPRNT_BLOCKORUNBLOCK'").Count
+            If rightCount > 0 Then strblocorunblock = "" Else strblocorunblock = "display: none;"
+            rightCount = dtMenus.Select("CMENU_UNIQUEID='RESULT_ENTRY_CANCELLATION'").Count
+            If rightCount > 0 Then strcancel = "Y" Else strcancel = "N"
+            rightCount = dtMenus.Select("CMENU_UNIQUEID='SAMPLE_CANCELLATION'").Count
+            If rightCount > 0 Then Samplecancel = "Y" Else Samplecancel = "N"
+            rightCount = dtMenus.Select("CMENU_UNIQUEID='ALOW_LABTECHN_EDIT_VERIFICATION'").Count
+            If rightCount > 0 Then EnabAllTech = "Y" Else EnabAllTech = "N"
             clsFunction.CheckSession()
             paramData("pg_Code") = paramData("pg_Code").ToString.TrimEnd(",")
             Dim strqueryForSampno As String = ""
@@ -101,7 +96,6 @@ Partial Class LR_ResultVerificationHome
                 sbdiv.Append("</tr>")
                 sbdiv.Append("</thead>")
                 For Each rowmain As DataRow In dtMainProcedure.Rows
-                    Dim codevalue As Object = dt.Rows(0)("PD_CODE")
                     sbdiv.Append("<tbody>")
                     Dim groupEdit As String = ""
                     Dim PartialRefund As String = ""
@@ -280,7 +274,6 @@ Partial Class LR_ResultVerificationHome
                         End If
                         sbdiv.Append("<td><input type='text'  " & AllowTech & "  class='txtLbDesc' id='txtLbDesc" + rowno.ToString + "' style='width: 91%;'  data-ltCode='" & Ltcode.Trim & "' value='" & LtcName & "' /></td>")
                         sbdiv.Append("<td><select style='width:110px;' id='SelectStatus' " & DisableEntry & " data-proResult='" & PrelimCol & "' data-old='" & row("TSC_CHECKED").ToString.Trim() & "'  class='Select'>")
-                        Dim selectvalue As Integer = 0
                         If row("TSC_CHECKED").ToString.Trim() = "N" Then
                             sbdiv.Append("<option selected value='N'>Not Checked</option>")
                         Else
@@ -288,14 +281,14 @@ Partial Class LR_ResultVerificationHome
                         End If
                         If row("PDC_DOUBLEVERIFICATION") = "Y" Then
                             If row("TSC_CHECKED").ToString.Trim() = "F" Then
-                                selectvalue = 1 : sbdiv.Append("<option selected value='F'>Preliminary Check</option>")
+                                sbdiv.Append("<option selected value='F'>Preliminary Check</option>")
                             Else
                                 sbdiv.Append("<option  value='F'>Preliminary Check</option>")
                             End If
                         End If
-                        EditresultEnable = 0 : EditresultEnable = dtMenus.Select("CMENU_UNIQUEID='RESULT_CHECKING'").Count
+                        rightCount = dtMenus.Select("CMENU_UNIQUEID='RESULT_CHECKING'").Count
 
-                        If EditresultEnable > 0 Then
+                        If rightCount > 0 Then
                             If Not row("PDC_DOUBLEVERIFICATION") = "Y" Then
                                 If row("TSC_CHECKED").ToString.Trim() = "N" Or row("TSC_CHECKED").ToString.Trim() = "P" Then
                                     sbdiv.Append("<option value='Y'>Checked Ok</option>")
@@ -307,7 +300,7 @@ Partial Class LR_ResultVerificationHome
                             End If
                         End If
                         If row("TSC_CHECKED").ToString.Trim() = "P" Then
-                            selectvalue = 1 : sbdiv.Append("<option selected value='P' >Provisional Result</option>")
+                            sbdiv.Append("<option selected value='P' >Provisional Result</option>")
                         Else
                             sbdiv.Append("<option value='P'>Provisional Result</option>")
                         End If
@@ -351,14 +344,14 @@ Partial Class LR_ResultVerificationHome
                         sbdiv.Append("<td><img  src='../img/Edit.png' style='top: 4px;" & stredit & "' data-test='" & row("TSC_PDCODESUB") & "'  data-pgcode='" & row("pg_code") & "'  data-entered='" & row("TSC_ENTERED") & "'   data-Bmno='" & row("bm_no") & "' data-ptno='" & row("Pt_no") & "' data-TestDate='" & TestDateTime & "'  data-BmdDate='" & CDate(row("BMD_DATE")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & "' data-pdcode='" & row("Pd_Code") & "' data-test='" & row("TSC_PDCODESUB") & "' data-type='" & row("PDC_REPTYPE") & "' data-bmccnt='" & row("BMC_CNT") & "' data-namemainproc='" & row("pdc_desc") & "' data-bmcslno='" & row("bmc_slno") & "' data-nametest='" & row("testDesc") & "' alt='Result Edit' class='btnresultEntry NewButton' title='Result Editing'><label class='LblSave'></label></td>")
                         If row("TSC_PRINTED") = "B" Then ''BLOCK 
                             Dim objlabBll As New LabResultBLL
-                            Dim dtbloackdeat As New DataTable
+                            Dim dtBlockDetails As New DataTable
 
-                            dtbloackdeat = objlabBll.GetPrintBlockDetails(row("BMC_SLNO"), row("BMC_CNT"), row("PD_CODE"), row("TSC_PDCODESUB"))
+                            dtBlockDetails = objlabBll.GetPrintBlockDetails(row("BMC_SLNO"), row("BMC_CNT"), row("PD_CODE"), row("TSC_PDCODESUB"))
                             Dim Datareson As String = ""
                             Dim Datauser As String = ""
-                            If dtbloackdeat.Rows.Count > 0 Then
-                                Datareson = "data-BlockReason='" & HttpUtility.HtmlAttributeEncode(IIf(IsDBNull(dtbloackdeat.Rows(0)("RBC_REASON")), "", dtbloackdeat.Rows(0)("RBC_REASON"))) & "'"
-                                Datauser = "data-BlockUser='" & IIf(IsDBNull(dtbloackdeat.Rows(0)("BlkUsName")), "", dtbloackdeat.Rows(0)("BlkUsName")) & "'"
+                            If dtBlockDetails.Rows.Count > 0 Then
+                                Datareson = "data-BlockReason='" & HttpUtility.HtmlAttributeEncode(IIf(IsDBNull(dtBlockDetails.Rows(0)("RBC_REASON")), "", dtBlockDetails.Rows(0)("RBC_REASON"))) & "'"
+                                Datauser = "data-BlockUser='" & IIf(IsDBNull(dtBlockDetails.Rows(0)("BlkUsName")), "", dtBlockDetails.Rows(0)("BlkUsName")) & "'"
                             Else
                                 Datareson = "data-BlockReason=''"
                                 Datauser = "data-BlockUser=''"
