@@ -11,13 +11,9 @@ Partial Public Class LR_ResultVerificationHome
     <Services.WebMethod()>
     Public Shared Function UpdateAllTestResultSatus(ByVal paramData As Dictionary(Of String, String)) As String
         Dim ObjLabResultBLL As LabResultBLL = New LabResultBLL
-        Dim dt As DataTable = New DataTable
         Dim strStatus As String
-        Dim sb As Text.StringBuilder = New Text.StringBuilder
         Dim fn As GenFunction = New GenFunction
-        Dim obj As LabResultVerifyDTO = New LabResultVerifyDTO()
         Dim StrPdCode As String
-        sb.Append("")
         strStatus = ""
 
         Try
@@ -36,7 +32,6 @@ Partial Public Class LR_ResultVerificationHome
             End If
 
         Catch ex As Exception
-            Dim _genFn As GenFunction = New GenFunction
             fn.AddToLogFile("Method Name : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception Name: " + ex.Message + "Exception Source : " + ex.Source, "", "")
             Return "F"
         End Try
@@ -44,20 +39,15 @@ Partial Public Class LR_ResultVerificationHome
 
     <Services.WebMethod()>
     Public Shared Function UpdateTestResultSatus(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim strStatus As String
-        Dim sb As Text.StringBuilder = New Text.StringBuilder()
         Dim fn As GenFunction = New GenFunction
         Dim obj As LabResultVerifyDTO = New LabResultVerifyDTO
         Dim blnstatus As Object
         Dim ObjLabResultBLL As LabResultBLL = New LabResultBLL
-        Dim dt As DataTable = New DataTable
         Dim objlist As List(Of LabResultVerifyDTOList)
         Dim objreslut As LabResultVerifyDTOList
 
-        Dim lifindistinctcode As New List(Of String)
+        Dim pdCodeList As New List(Of String)
         objlist = New List(Of LabResultVerifyDTOList)
-        sb.Append("")
-        strStatus = ""
         Try
             fn.CheckSession()
             With obj
@@ -70,13 +60,13 @@ Partial Public Class LR_ResultVerificationHome
                     If dtpdcode.Rows.Count > 0 Then
                         For Each row As DataRow In dtpdcode.Rows
 
-                            lifindistinctcode.Add(row("pd_code"))
+                            pdCodeList.Add(row("pd_code"))
 
                             listofsubpdcode = listofsubpdcode & row("TSC_PDCODESUB") & ","
                         Next
-                        Dim distrinctebivector As List(Of String) = lifindistinctcode.Distinct().ToList()
-                        Dim countvalue As Integer = lifindistinctcode.Distinct().Count()
-                        For Each pdcode As String In distrinctebivector
+                        Dim distinctPdCodes As List(Of String) = pdCodeList.Distinct().ToList()
+                        Dim countvalue As Integer = distinctPdCodes.Count
+                        For Each pdcode As String In distinctPdCodes
                             listofpdcode = listofpdcode & "" & pdcode & ","
                         Next
 
@@ -138,7 +128,6 @@ Partial Public Class LR_ResultVerificationHome
                     .CancelReason = ""
                 End If
             End With
-            blnstatus = Nothing
             If paramData.Item("Checked") = "X" And paramData.Item("grouptype") = "group" Then
                 blnstatus = ObjLabResultBLL.CancelResultChecking(obj)
             Else
@@ -151,7 +140,6 @@ Partial Public Class LR_ResultVerificationHome
                 Return "F"
             End If
         Catch ex As Exception
-            Dim _genFn As GenFunction = New GenFunction
             fn.AddToLogFile("Method Name : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception Name: " + ex.Message + " Exception Source : " + ex.Source, "", "")
             Return "F"
         End Try
@@ -160,12 +148,7 @@ Partial Public Class LR_ResultVerificationHome
     <Services.WebMethod()>
     Public Shared Function FormulaCalculation(ByVal paramData As Dictionary(Of String, String)) As String
         Dim ObjLabResultBLL As LabResultBLL = New LabResultBLL
-        Dim dt As DataTable = New DataTable
-        Dim strStatus As String
-        Dim sb As Text.StringBuilder = New Text.StringBuilder()
         Dim fn As GenFunction = New GenFunction
-        sb.Append("")
-        strStatus = ""
         Try
             fn.CheckSession()
             Dim bmcCnt As String = ""
@@ -181,18 +164,13 @@ Partial Public Class LR_ResultVerificationHome
                 proFormula = dtProcFormula.Rows(0).Item("PDC_FORMULA")
             End If
 
-            'First Find The Char Length of the Formula
-            Dim arrProcNames(proFormula.Trim().Length) As String
             If (proFormula.Trim.Length > 0) Then
                 Dim pos As Integer = 0
-                Dim totProcCount As Integer = 0
                 Dim rProcCode As String = ""
-                Dim procResult As Double = 0.0
                 While pos <= proFormula.Trim.Length - 1
                     Dim searchChar As Char = proFormula(pos)
                     Select Case searchChar
                         Case "#"c
-                            Dim pos1 As Integer = pos
                             Dim pos2 As Integer = proFormula.IndexOf("#")
                             Dim pdCodeForFormula As String = proFormula.Substring(pos2 + 1, 4)
                             If pdCodeForFormula.Trim.Length = 4 Then
@@ -236,7 +214,6 @@ Partial Public Class LR_ResultVerificationHome
             End If
             Return "E"
         Catch ex As Exception
-            Dim _genFn As GenFunction = New GenFunction
             fn.AddToLogFile("Method Name : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception Name: " + ex.Message + " Exception Source : " + ex.Source, "", "")
             Return "E"
         End Try
@@ -245,15 +222,8 @@ Partial Public Class LR_ResultVerificationHome
     <Services.WebMethod()>
     Public Shared Function SendSMSWhenLastLabResultVerified(ByVal paramData As Dictionary(Of String, String)) As String
         Dim ObjLabResultBLL As LabResultBLL = New LabResultBLL
-        Dim dt As DataTable = New DataTable
-        Dim strStatus As String
-        Dim sb As Text.StringBuilder = New Text.StringBuilder()
         Dim fn As GenFunction = New GenFunction
-        Dim obj As LabResultVerifyDTO = New LabResultVerifyDTO
-        Dim _genFn As GenFunction = New GenFunction
 
-        sb.Append("")
-        strStatus = ""
         Try
             fn.CheckSession()
 
@@ -276,14 +246,8 @@ Partial Public Class LR_ResultVerificationHome
     <Services.WebMethod()>
     Public Shared Function UpdateAllTestGroupResultSatus(ByVal paramData As Dictionary(Of String, String)) As String
         Dim ObjLabResultBLL As LabResultBLL = New LabResultBLL
-        Dim dt As DataTable = New DataTable
-        Dim strStatus As String
-        Dim sb As Text.StringBuilder = New Text.StringBuilder()
         Dim fn As GenFunction = New GenFunction
-        Dim obj As LabResultVerifyDTO = New LabResultVerifyDTO
         Dim outPutFlag
-        sb.Append("")
-        strStatus = ""
         Try
             fn.CheckSession()
 
@@ -298,7 +262,6 @@ Partial Public Class LR_ResultVerificationHome
                 End If
             End If
         Catch ex As Exception
-            Dim _genFn As GenFunction = New GenFunction
             fn.AddToLogFile("Method Name : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception Name: " + ex.Message + "Exception Source : " + ex.Source, "", "")
             Return "F"
         End Try
@@ -315,7 +278,6 @@ Partial Public Class LR_ResultVerificationHome
     <Services.WebMethod()>
     Public Shared Function ResultPrint(ByVal paramData As Dictionary(Of String, String)) As String
         Try
-            Dim items As System.Web.UI.WebControls.Table = New System.Web.UI.WebControls.Table
             Dim AccessDt As DataTable
             AccessDt = New MenuBLL().GetUserMenuData(HttpContext.Current.Session("HoCode"), HttpContext.Current.Session("UserCode"), HttpContext.Current.Session("UserName"), "LR", "S", "")
             Dim accessHidRes As Integer = 0
@@ -323,7 +285,7 @@ Partial Public Class LR_ResultVerificationHome
             accessHidRes = AccessDt.Select("CMENU_UNIQUEID='ALLOW_TO_VIEW_HIDDEN_RESU'").Count()
 
             Dim samplingdt As DataTable = New DataTable()
-            Dim objectlablist As LabResultBLL = New LabResultBLL
+            Dim objLabResultBLL As LabResultBLL = New LabResultBLL
             samplingdt.Columns.Add("BmcSlno")
             samplingdt.Columns.Add("BmcCnt")
             samplingdt.Columns.Add("BmNo")
@@ -334,9 +296,8 @@ Partial Public Class LR_ResultVerificationHome
 
             Dim testdata As DataTable
             Dim newrow As DataRow
-            testdata = New DataTable()
-            testdata = objectlablist.GetSelectedResultFromVerification(paramData.Item("BmcSlno"), "'" & paramData.Item("pdCode").Trim().Replace(",", "','") & "'")
-            For Each row1 As Object In testdata.Rows
+            testdata = objLabResultBLL.GetSelectedResultFromVerification(paramData.Item("BmcSlno"), "'" & paramData.Item("pdCode").Trim().Replace(",", "','") & "'")
+            For Each row1 As DataRow In testdata.Rows
 
                 newrow = samplingdt.NewRow
 
