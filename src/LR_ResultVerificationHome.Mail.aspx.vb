@@ -19,7 +19,7 @@ Partial Public Class LR_ResultVerificationHome
 
     Protected WithEvents btnCancel As Global.System.Web.UI.HtmlControls.HtmlInputButton
 
-#Region " Webb Medhods "
+#Region " Web Methods "
     <WebMethod()> _
     Public Shared Function ResultMail(ByVal paramData As Dictionary(Of String, String)) As String
         ' Any exception, including a missing "ptNo", "BmcSlno" or "bmNo" key, ends in the single
@@ -27,21 +27,19 @@ Partial Public Class LR_ResultVerificationHome
         Try
             ' The value under "ptNo" is used as the patient number for the lookup; a blank or
             ' whitespace-only value returns the not-found warning without querying.
-            Dim emailAddress As String = paramData.Item("ptNo")
-            Dim mailext As New GenFunction()
-            If emailAddress.ToString().Trim.Length > 0 Then
+            Dim ptNo As String = paramData.Item("ptNo")
+            If ptNo.Trim.Length > 0 Then
                 Dim sb As New System.Text.StringBuilder
                 Dim objBll As New PatientBLL
                 Dim ds As New DataTable
-                ds = objBll.GetPatientById(emailAddress, "", "")
+                ds = objBll.GetPatientById(ptNo, "", "")
                 If ds.Rows.Count > 0 Then
                     ' Get Allow to view hidden result Menu
-                    Dim _tblHidden As New Table
                     Dim dtMenu As DataTable = New MenuBLL().GetUserMenuData(CStr(HttpContext.Current.Session("HoCode")), CStr(HttpContext.Current.Session("UserCode")), CStr(HttpContext.Current.Session("UserName")), "LR", "S", "")
-                    Dim btnCount As Integer = 0
+                    Dim accessHidRes As Integer = 0
                     ' Any menu row with this unique id grants the right to see hidden results;
                     ' zero rows means hidden results are dropped.
-                    btnCount = dtMenu.Select("CMENU_UNIQUEID='ALLOW_TO_VIEW_HIDDEN_RESU'").Count
+                    accessHidRes = dtMenu.Select("CMENU_UNIQUEID='ALLOW_TO_VIEW_HIDDEN_RESU'").Count
                     Dim dt As DataTable = New DataTable
                     Dim objpdc As New LabResultBLL
                     ' Create DataTable Columns
@@ -68,7 +66,7 @@ Partial Public Class LR_ResultVerificationHome
 
                                 ' A hidden result is only copied when the user holds the right;
                                 ' otherwise it is left out silently.
-                                If btnCount > 0 Then
+                                If accessHidRes > 0 Then
                                     dr1("BmcSlno") = dr("BMC_SLNO")
                                     dr1("BmcCnt") = dr("BMC_CNT")
                                     dr1("BmNo") = dr("BM_NO")
