@@ -225,7 +225,7 @@ Partial Public Class LR_ResultVerificationHome
                     If paramData("sFilter").Trim.Length > 0 Then
                         SQLWhere = " upper( DOCTOR.DOC_NAME)  like '%" & paramData("sFilter").Trim.ToUpper().Replace("'", "''") & "%'"
                     End If
-                    dtList = LabResultBLL.GetDocotrMulti(SQLWhere, HttpContext.Current.Session("HoCode"))
+                    dtList = LabResultBLL.GetDoctorMulti(SQLWhere, HttpContext.Current.Session("HoCode"))
                     If dtList.Rows.Count > 0 Then
                         sBuilderHTML.AppendLine("<Ul>")
                     End If

@@ -138,7 +138,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         ''' <summary>Doctors of the hospital; where is the page's own SQL on DOCTOR.</summary>
-        Public Function GetDocotrMulti(ByVal where As String, ByVal hoCode As String) As DataTable
+        Public Function GetDoctorMulti(ByVal where As String, ByVal hoCode As String) As DataTable
             Return GetTable("SELECT DOCTOR.DOC_NAME, DOCTOR.DO_CODE FROM DOCTOR WHERE DOCTOR.HO_CODE = @ho" & If(where.Trim.Length > 0, " AND " & where, "") & " ORDER BY DOCTOR.DOC_NAME", "@ho", hoCode)
         End Function
 
